@@ -25,7 +25,7 @@ Public Class NotifClasses
         'Default Parameters Loader
         Public Sub LoadDefaultParameters()
             _NotificationRule = 1
-            _NotificationTimeOut = 3
+            _NotificationTimeOut = "3 Hour"
             _LoggingFile = ""
         End Sub
 
