@@ -493,7 +493,7 @@ Public Class NotifClasses
         Private _SMSComPort As String = ""
         Private _SMSEnabled As Boolean = False
         ''' <summary>
-        ''' Kept as a field and replaced on every TestPhone call.
+        ''' Kept as a field and replaced on every TestPhone and Notify call.
         ''' </summary>
         Private device As GsmLink.GsmDevice
 
@@ -546,8 +546,18 @@ Public Class NotifClasses
 
         'Notification sending function
         Public Function Notify(ByVal Subject As String, ByVal MessageString As String) As Boolean
-
-            Return True
+            Try
+                ' A blank receiver number or port returns False without reaching the modem.
+                If Trim(_SMSReceiverNumber) = "" Or Trim(_SMSComPort) = "" Then Return False
+                device = New GsmLink.GsmDevice("notify", GsmLink.Comm.CommDriverFactory.GetCommDriver(_SMSComPort))
+                device.Start()
+                device.SendMessage(_SMSReceiverNumber, MessageString)
+                device.Stop()
+                Return True
+            Catch ex As Exception
+                TextFileLogging(ex.Message)
+                Return False
+            End Try
         End Function
 
         'Functions to test the phone
