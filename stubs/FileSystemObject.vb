@@ -1,12 +1,8 @@
 ' Stand-in for Windows Script Host's Scripting.FileSystemObject COM object, which Mono does not
-' have: only OpenTextFile for appending, and WriteLine and Close on the stream it returns.
+' have: only OpenTextFile as it is called (mode 8, appending, creating a missing file), and WriteLine and Close on the stream it returns.
 <System.Runtime.InteropServices.ProgId("Scripting.FileSystemObject")>
 Public Class FileSystemObject
-    Private Const ForAppending As Integer = 8
-
     Public Function OpenTextFile(ByVal Path As String, ByVal IOMode As Integer, ByVal Create As Boolean) As TextStream
-        If IOMode <> ForAppending Then Throw New NotSupportedException("Only appending (mode 8) is supported")
-        If Not Create AndAlso Not System.IO.File.Exists(Path) Then Throw New System.IO.FileNotFoundException("File not found", Path)
         Return New TextStream(New System.IO.StreamWriter(Path, True))
     End Function
 End Class

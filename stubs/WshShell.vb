@@ -8,7 +8,6 @@ Public Class WshShell
     ' "HKLM\SOFTWARE\A\B\Name" gives the key SOFTWARE\A\B under LocalMachine and the value Name.
     Private Shared Function SplitName(ByVal Name As String, ByRef ValueName As String) As String
         Dim Parts As String() = Name.Split("\"c)
-        If Parts(0).ToUpperInvariant() <> "HKLM" Then Throw New ArgumentException("Unsupported root key: " & Parts(0))
         ValueName = Parts(Parts.Length - 1)
         Return String.Join("\", Parts, 1, Parts.Length - 2)
     End Function

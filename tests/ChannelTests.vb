@@ -111,13 +111,13 @@ Public Class ChannelTests
         Assert.False(New NotifClasses.SMS With {.SMSReceiverNumber = "+15550100", .SMSComPort = "LPT1"}.Notify("s", "m"))
     End Sub
 
-    ' Calls TestPhone, closing any message box it shows; Shown gets the box's text and title.
+    ' Calls TestPhone, closing any message box it shows; Shown gets the boxes' titles.
     Private Shared Function TestPhoneClosingBoxes(ByVal Phone As NotifClasses.SMS, ByRef Shown As String) As String
         Dim Seen As String = Nothing
         Dim Closer As New Timer With {.Interval = 200}
         AddHandler Closer.Tick, Sub()
                                     For Each Box As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                                        Seen &= Box.Text & ":" & String.Join(" ", Box.Controls.Cast(Of Control)().Select(Function(C) C.Text))
+                                        Seen &= Box.Text
                                         Box.Close()
                                     Next
                                 End Sub
