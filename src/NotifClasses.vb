@@ -555,6 +555,8 @@ Public Class NotifClasses
                 device.Stop()
                 Return True
             Catch ex As Exception
+                ' A modem that started is stopped again, so that its port is free for later use.
+                If Not device Is Nothing AndAlso device.IsStarted Then device.Stop()
                 TextFileLogging(ex.Message)
                 Return False
             End Try
@@ -595,11 +597,12 @@ Public Class NotifClasses
                                                         vbCrLf
 
                     MsgBox(msgText, vbOKOnly + vbInformation, "HealthMonitor Interface")
-                    ' Stop is reached only on the started path after the message box has been
-                    ' closed.
+                    ' On the started path, Stop follows the closed message box; a failure after
+                    ' Start stops the device in the Catch below.
                     device.Stop()
                 End If
             Catch ex As Exception
+                If Not device Is Nothing AndAlso device.IsStarted Then device.Stop()
                 ' The failure text goes back to the caller and is not shown here.
                 Return "Failed to test phone" & vbCrLf & ex.Message
             End Try
