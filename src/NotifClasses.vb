@@ -762,8 +762,10 @@ Public Class NotifClasses
                 ' is not checked, so True means only that the process ended.
                 If ScriptProc.HasExited = False Then
                     ScriptProc.Kill()
+                    ScriptProc.Dispose()
                     Return False
                 Else
+                    ScriptProc.Dispose()
                     Return True
                 End If
             Catch ex As Exception
