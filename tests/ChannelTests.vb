@@ -1,4 +1,4 @@
-' Jobs 3 to 8: the channels' Notify, SMS.TestPhone and the icons.
+' The channels' Notify, SMS.TestPhone and the icons.
 Imports System.Net
 Imports System.Windows.Forms
 

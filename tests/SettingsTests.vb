@@ -1,4 +1,4 @@
-' Jobs 1 and 2: settings saved and read through the registry, and ProcessEngine.Log.
+' Settings saved and read through the registry, and ProcessEngine.Log.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class SettingsTests
