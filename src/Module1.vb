@@ -41,7 +41,7 @@ Module Module1
     Public Function GetImage(ByVal Name As String) As Image
         Try
             Dim thisExe As Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
-            Dim RootName As String = thisExe.GetName().Name.ToString
+            Dim RootName As String = thisExe.GetName().Name
             ' Resources are named after the assembly name plus ".". A missing resource returns
             ' Nothing.
             Dim file As System.IO.Stream = thisExe.GetManifestResourceStream(RootName & "." & Name)
