@@ -441,14 +441,12 @@ Public Class NotifClasses
         Public Function Notify(ByVal Subject As String, ByVal MessageString As String) As Boolean
             ' Any error starting the command ends up as False.
             Try
-                'the function Shell needs an integer value, here it's just a storage for the function return
-                Dim retval As Long
                 ' A blank or whitespace-only receiver returns False without running anything.
                 If Trim(_NETSENDReceiverAddress) = "" Then Return False
                 ' Double quotes in the message become single quotes so the text stays one
-                ' quoted argument. Style 0 hides the window and Wait False returns at once, so
-                ' True means only that the command was started, not that the message arrived.
-                retval = Shell("net send " & _NETSENDReceiverAddress & " """ & MessageString.Replace("""", "'") & """", 0, False, -1)
+                ' quoted argument. AppWinStyle.Hide hides the window and Wait False returns at once,
+                ' so True means only that the command was started, not that the message arrived.
+                Shell("net send " & _NETSENDReceiverAddress & " """ & MessageString.Replace("""", "'") & """", AppWinStyle.Hide, False, -1)
                 Return True
             Catch ex As Exception
                 Return False
