@@ -724,10 +724,8 @@ Public Class NotifClasses
                 If Trim(_ScriptPath) = "" Then Return False
 
                 Dim ScriptProc As New Process()
-                Dim ScriptPath As String
                 Dim ScriptArguments As String
 
-                ScriptPath = _ScriptPath
                 ScriptArguments = _ScriptArguments
 
                 ' Each placeholder is replaced by quoted text with inner double quotes turned
@@ -743,7 +741,7 @@ Public Class NotifClasses
                 ' Line breaks were swapped for the symbol after the placeholders were filled,
                 ' so the swap also covers line breaks brought in by the subject and the
                 ' message.
-                ScriptProc.StartInfo.FileName = ScriptPath
+                ScriptProc.StartInfo.FileName = _ScriptPath
                 ScriptProc.StartInfo.Arguments = """" & ScriptArguments & """"
                 ScriptProc.StartInfo.Arguments = ScriptArguments
                 ScriptProc.StartInfo.WindowStyle = ProcessWindowStyle.Hidden 'hides cmd.exe box
