@@ -742,7 +742,6 @@ Public Class NotifClasses
                 ' so the swap also covers line breaks brought in by the subject and the
                 ' message.
                 ScriptProc.StartInfo.FileName = _ScriptPath
-                ScriptProc.StartInfo.Arguments = """" & ScriptArguments & """"
                 ScriptProc.StartInfo.Arguments = ScriptArguments
                 ScriptProc.StartInfo.WindowStyle = ProcessWindowStyle.Hidden 'hides cmd.exe box
                 ' Together with the hidden window style, this keeps a console window from
